@@ -78,3 +78,56 @@ Public Class ModeloBase
 #End Region '"IDisposable Support"
 
 End Class
+
+''' <summary>
+''' ICommand built from the action that executes it and the function that says whether it can
+''' execute. WPF asks CanExecute again whenever the CommandManager suggests it.
+''' </summary>
+Public Class DelegateCommand
+    Implements Input.ICommand, IDisposable
+
+    Private campoExecute As Action(Of Object)
+    Private campoCanExecute As Func(Of Object, Boolean)
+
+    Public Property ComandoNombre As String
+    Public Property ComandoDescripcion As String
+    Public Property KeyGesture As Input.KeyGesture
+
+    Public Sub New(paramExecute As Action(Of Object), paramCanExecute As Func(Of Object, Boolean))
+        campoExecute = paramExecute
+        campoCanExecute = paramCanExecute
+    End Sub
+
+    Public Custom Event CanExecuteChanged As EventHandler Implements Input.ICommand.CanExecuteChanged
+        AddHandler(value As EventHandler)
+            AddHandler Input.CommandManager.RequerySuggested, value
+        End AddHandler
+        RemoveHandler(value As EventHandler)
+            RemoveHandler Input.CommandManager.RequerySuggested, value
+        End RemoveHandler
+        RaiseEvent(sender As Object, e As EventArgs)
+            Input.CommandManager.InvalidateRequerySuggested()
+        End RaiseEvent
+    End Event
+
+    Public Function CanExecute(parameter As Object) As Boolean Implements Input.ICommand.CanExecute
+        Return campoCanExecute Is Nothing OrElse campoCanExecute(parameter)
+    End Function
+
+    Public Sub Execute(parameter As Object) Implements Input.ICommand.Execute
+        campoExecute?.Invoke(parameter)
+    End Sub
+
+#Region "IDisposable Support"
+    Protected Overridable Sub Dispose(disposing As Boolean)
+        campoExecute = Nothing
+        campoCanExecute = Nothing
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Dispose(True)
+        GC.SuppressFinalize(Me)
+    End Sub
+#End Region
+
+End Class

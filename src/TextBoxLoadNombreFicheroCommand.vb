@@ -21,7 +21,7 @@ Public NotInheritable Class TextBoxLoadNombreFicheroCommand : Inherits DelegateC
     ''' </summary>
     ''' <param name="parameter">TextBox a mostrar nombre de ficero</param>
     <SuppressMessage("Microsoft.Performance", "CA1801:ReviewUnusedParameters", MessageId:="sender")>
-    Private Sub cmdExecute(ByVal parameter As Object)
+    Private Shared Sub cmdExecute(ByVal parameter As Object)
         If Not parameter Is Nothing Then
             ' TryCast gives Nothing for any parameter that is not a TextBox, so the command
             ' then does nothing.
@@ -52,7 +52,7 @@ Public NotInheritable Class TextBoxLoadNombreFicheroCommand : Inherits DelegateC
     ''' Indexer para obtener si se puede ejcutar el comando (ejem: textBox not null)
     ''' </summary>
     ''' <param name="parameter">Parametro del comando</param>
-    Private ReadOnly Property cmdCanExecute(ByVal parameter As Object) As Boolean
+    Private Shared ReadOnly Property cmdCanExecute(ByVal parameter As Object) As Boolean
         Get
             ' The command is always enabled, so cmdExecute is the only place that checks the
             ' parameter.

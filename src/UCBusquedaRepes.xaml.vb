@@ -96,6 +96,7 @@ Partial Public Class UCBusquedaRepes
 
    Private Sub ControlBuscaFicherosTask_ZTaskBotonCancelarPulsado(sender As Object, e As RoutedEventArgs) Handles ControlBuscaFicherosTask.ZTaskBotonCancelarPulsado
       Me.ControlListView.UnselectAll()
+      If Me.ObjContenidoBuscadorFicherosIguales Is Nothing Then Return
       Me.ObjContenidoBuscadorFicherosIguales.ColeccionObservable.Clear()
    End Sub
 
@@ -259,7 +260,7 @@ Partial Public Class UCBusquedaRepes
 
       ' The work runs on the thread pool so the window stays responsive. The outcome is read
       ' afterwards from TaskStatus rather than from an exception.
-      Await Task.Run(Sub() Me.ObjContenidoBuscadorFicherosIguales.ExecuteTrabajo())
+      Await System.Threading.Tasks.Task.Run(Sub() Me.ObjContenidoBuscadorFicherosIguales.ExecuteTrabajo())
 
       ' Any status other than these three leaves the "Iniciando" text in place, and the list is
       ' not rebound.

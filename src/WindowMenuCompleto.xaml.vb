@@ -92,7 +92,7 @@ Public Class WindowMenuCompleto
                 End If
 
                 aGrabarIni.WriteValue(aKey, NameOf(Me.Topmost), Me.Topmost)
-                aGrabarIni.WriteValue(aKey, NameOf(Me.WindowState), Me.WindowState.ToString)
+                aGrabarIni.WriteValue(aKey, NameOf(Me.WindowState), CInt(Me.WindowState))
                 aGrabarIni.WriteValue(aKey, "DirectorioInicialString", Me.ControlBuscaRepetidos.ControlBuscaFicherosTask.ZDirectorioInicialString)
                 aGrabarIni.Flush()
             End Using

@@ -149,11 +149,12 @@ Namespace LayerModelo
             Return CreateNew()
         End Function
         ''' <summary>
-        ''' Efectua la prueba de que el elemento esta vacio.
+        ''' Efectua la prueba de que el elemento esta vacio: tiene lo que le dan Reset y Empty, sin
+        ''' nombre de fichero, con el hash "0x0000" y sin seleccionar.
         ''' </summary>
         ''' <returns></returns>
         Public Function IsEmpty() As Boolean
-            Throw New NotImplementedException("IsEmpty - No esta escrita")
+            Return Me.NombreCompletoFichero Is Nothing AndAlso String.Equals(Me.ValorMd5Hash, "0x0000") AndAlso Not Me.SeleccionadoParaBorrar
         End Function
         ''' <summary>
         ''' Sobre carga del interface de cadena para el elemento.

@@ -356,7 +356,7 @@ Namespace Util.Criptografia
         ''' True only with a file name that is set, not empty, existing and non-zero in length, and
         ''' an algorithm other than None. Zero-length files are never hashed.
         ''' </summary>
-        Public Function CanExecute() As Boolean
+        Public Function CanExecute() As Boolean Implements ICommandSencilla.CanExecute
 
             Dim canExecuteValor = True
 

@@ -1,0 +1,5 @@
+''' <summary>
+''' Arranque: abre WindowMenuCompleto (StartupUri).
+''' </summary>
+Class Application
+End Class
