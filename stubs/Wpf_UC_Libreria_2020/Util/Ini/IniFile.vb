@@ -34,8 +34,9 @@ Namespace Util.Ini
         End Function
 
         Public Function GetString(paramSeccion As String, paramClave As String, paramPorDefecto As String) As String
+            Dim seccion As Dictionary(Of String, String) = Nothing
             Dim valor As String = Nothing
-            If ObtenerSeccion(paramSeccion).TryGetValue(paramClave, valor) Then Return valor
+            If campoSecciones.TryGetValue(paramSeccion, seccion) AndAlso seccion.TryGetValue(paramClave, valor) Then Return valor
             Return paramPorDefecto
         End Function
 
@@ -66,7 +67,7 @@ Namespace Util.Ini
         ''' </summary>
         Public Sub Flush()
             Using escritor As New StreamWriter(campoRuta, False)
-                For Each seccion In campoSecciones.Where(Function(s) s.Value.Count > 0)
+                For Each seccion In campoSecciones
                     escritor.WriteLine("[{0}]", seccion.Key)
                     For Each valor In seccion.Value
                         escritor.WriteLine("{0}={1}", valor.Key, valor.Value)
