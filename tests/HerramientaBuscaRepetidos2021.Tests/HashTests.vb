@@ -30,8 +30,30 @@ Public Class HashTests
         For Each tarea In tareas
             tarea.ExecuteTrabajo()
             Assert.Equal("0x0000", tarea.ValorHashCalculado)
+            Assert.Equal(TaskStatus.Faulted, tarea.TaskStatus)
+            Assert.False(tarea.IsBusy)
             tarea.Dispose()
         Next
+        Dim sinNombre = HashDeUnFicheroCqsTask2021.CreateNew()
+        Assert.Throws(Of ArgumentNullException)(Sub() sinNombre.ExecuteTrabajo())
+        Assert.Equal(TaskStatus.Faulted, sinNombre.TaskStatus)
+        Assert.False(sinNombre.IsBusy)
+    End Sub
+
+    ''' <summary>
+    ''' Past 2 GB the bytes done, block number times block size, no longer fit in an Integer. The
+    ''' file is sparse, so it takes no room on disk.
+    ''' </summary>
+    <Fact>
+    Public Sub HashDeUnFichero_MayorDe2GBConProgreso_Termina()
+        Dim ruta = Path.Combine(Carpeta, "grande.bin")
+        Using fichero As New FileStream(ruta, FileMode.CreateNew)
+            fichero.SetLength(Integer.MaxValue + 2L)
+        End Using
+        Using tarea As New HashDeUnFicheroCqsTask2021(New FileInfo(ruta), HashMetodosE.Md5Hash, 1 << 20, New ProgresoAnotado, Nothing)
+            tarea.ExecuteTrabajo()
+            Assert.Equal(TaskStatus.RanToCompletion, tarea.TaskStatus)
+        End Using
     End Sub
 
     ''' <summary>

@@ -217,7 +217,11 @@ Namespace Util.Criptografia
             ' ---------------------------------------
             ' --- Comprobamos que no tengamos ningún campo vacio
             ' ---------------------------------------
+            ' Both early exits come before the Try, so they end the run as Faulted and not busy
+            ' themselves.
             If NombreFichero Is Nothing Then
+                Me.TaskStatus = TaskStatus.Faulted
+                Me.IsBusy = False
                 Throw New ArgumentNullException("Pues no, nombre fichero no puede ser null")
             End If
 
@@ -225,6 +229,8 @@ Namespace Util.Criptografia
             If Not CanExecute() Then
                 ' --- Comprobamos que no tengamos ningún campo vacio
                 ValorHashCalculado = "0x0000"
+                Me.TaskStatus = TaskStatus.Faulted
+                Me.IsBusy = False
                 Exit Sub
             End If
 
@@ -299,8 +305,8 @@ Namespace Util.Criptografia
                                 ' --- actualizamos el mensaje y el porcentaje
                                 campoPorcentajeTextoInformacion = String.Format(" Tratando bloque [{0,3:##0}] - Fichero [{1}]", index, NombreFichero.Name)
                                 ' Approximate bytes processed, e.g. block 3 with 4096-byte blocks
-                                ' gives 12288.
-                                campoPorcentajeTareaRealizada = index * BlockSize
+                                ' gives 12288. Multiplied as Long, so files past 2 GB don't overflow.
+                                campoPorcentajeTareaRealizada = CLng(index) * BlockSize
                                 ProcentajeEvent.ValorParcial = campoPorcentajeTareaRealizada
                                 ProcentajeEvent.Identificador = campoPorcentajeTextoInformacion
                                 Me.Progress.Report(ProcentajeEvent)
