@@ -97,6 +97,8 @@ Partial Public Class UCBusquedaRepes
    Private Sub ControlBuscaFicherosTask_ZTaskBotonCancelarPulsado(sender As Object, e As RoutedEventArgs) Handles ControlBuscaFicherosTask.ZTaskBotonCancelarPulsado
       Me.ControlListView.UnselectAll()
       If Me.ObjContenidoBuscadorFicherosIguales Is Nothing Then Return
+      ' The source is disposed once its run ends, so only a run not yet ended is cancelled.
+      If Me.ObjContenidoBuscadorFicherosIguales.TaskStatus < TaskStatus.RanToCompletion Then Me.SourceCancellationToken.Cancel()
       Me.ObjContenidoBuscadorFicherosIguales.ColeccionObservable.Clear()
    End Sub
 
@@ -250,6 +252,8 @@ Partial Public Class UCBusquedaRepes
       ' ends.
       Me.SourceCancellationToken = New System.Threading.CancellationTokenSource
       Me.TokenCancellation = SourceCancellationToken.Token
+      ' A search started while this one hashes replaces the field, so this run disposes its own.
+      Dim SourceDeEstaEjecucion = Me.SourceCancellationToken
 
       'Visualizar estado Tras Ejecutarse
       Me.ControlBuscaFicherosTask.ZAccesoTextBoxInformacionText = $"Iniciando el proceso....  Espera"
@@ -273,7 +277,7 @@ Partial Public Class UCBusquedaRepes
          Case TaskStatus.Canceled
             Me.ControlBuscaFicherosTask.ZAccesoTextBoxInformacionText = "Cancelado por el usuario"
       End Select
-      Me.SourceCancellationToken.Dispose()
+      SourceDeEstaEjecucion.Dispose()
    End Sub
 
 End Class
