@@ -77,13 +77,13 @@ Namespace Util.Menus
             End Set
         End Property
         <UserScopedSetting()>
-        <DefaultSettingValue("System.Windows.Media.Colors")>
+        <DefaultSettingValue("White")>
         <SettingsDescription("Valor de la propiedad [Background] del formulario ")>
-        Public Property WindowBackgroundColor() As System.Windows.Media.Colors
+        Public Property WindowBackgroundColor() As System.Windows.Media.Color
             Get
-                Return CType(Me("WindowBackgroundColor"), Windows.Media.Colors)
+                Return CType(Me("WindowBackgroundColor"), Windows.Media.Color)
             End Get
-            Set(ByVal value As System.Windows.Media.Colors)
+            Set(ByVal value As System.Windows.Media.Color)
                 Me("WindowBackgroundColor") = value
             End Set
         End Property
