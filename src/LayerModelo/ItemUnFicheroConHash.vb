@@ -1,5 +1,6 @@
 Imports Dll_Wpf_UC_Libreria_2020
 Imports Dll_Wpf_UC_Libreria_2020.Util.NomFic
+Imports HerramientaBuscaRepetidos2021.Util.Criptografia
 Imports System.ComponentModel
 Imports System.IO
 Imports System.Reflection
@@ -137,7 +138,7 @@ Namespace LayerModelo
             Me.NombreCompletoFichero = Nothing
             ' "0x0000" is used as the "not hashed" value. It is not blank, so CountFicherosNodo
             ' treats it as a real hash.
-            Me.ValorMd5Hash = "0x0000"
+            Me.ValorMd5Hash = HashUtil2021.VALOR_HASH_VACIO
         End Sub
         ''' <summary>
         ''' Patron de devolver un ItemUnFicheroConHash VACIO.
@@ -154,7 +155,7 @@ Namespace LayerModelo
         ''' </summary>
         ''' <returns></returns>
         Public Function IsEmpty() As Boolean
-            Return Me.NombreCompletoFichero Is Nothing AndAlso String.Equals(Me.ValorMd5Hash, "0x0000") AndAlso Not Me.SeleccionadoParaBorrar
+            Return Me.NombreCompletoFichero Is Nothing AndAlso String.Equals(Me.ValorMd5Hash, HashUtil2021.VALOR_HASH_VACIO) AndAlso Not Me.SeleccionadoParaBorrar
         End Function
         ''' <summary>
         ''' Sobre carga del interface de cadena para el elemento.

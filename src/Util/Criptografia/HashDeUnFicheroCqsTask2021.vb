@@ -177,7 +177,7 @@ Namespace Util.Criptografia
                     swInforme.WriteLine(" {0,-18} [{1}]", "Hash algoritmo..:", AlgortimoCalculoHash.ToString)
                     ' "0x0000" is the same placeholder ExecuteCalculoHash leaves when no hash is
                     ' produced.
-                    swInforme.WriteLine(" {0,-18} [{1}]", "Hash valor......:", "0x0000")
+                    swInforme.WriteLine(" {0,-18} [{1}]", "Hash valor......:", HashUtil2021.VALOR_HASH_VACIO)
                 Else
                     swInforme.WriteLine(" {0,-18} [{1}]", "Fichero - Ruta .:", NombreFichero.Ruta)
                     swInforme.WriteLine(" {0,-18} [{1}]", "Fichero - Nombre:", NombreFichero.Name)
@@ -188,7 +188,7 @@ Namespace Util.Criptografia
                             swInforme.WriteLine("El algoritmo criptográfico no esta definido")
                             swInforme.WriteLine("No se puede calcular su valor Hash")
                             swInforme.WriteLine(" {0,-18} [{1}]", "Hash algoritmo..:", AlgortimoCalculoHash.ToString)
-                            swInforme.WriteLine(" {0,-18} [{1}]", "Hash valor......:", "0x0000")
+                            swInforme.WriteLine(" {0,-18} [{1}]", "Hash valor......:", HashUtil2021.VALOR_HASH_VACIO)
                         Case Else
                             swInforme.WriteLine(" {0,-18} [{1}]", "Hash Algoritmo..:", AlgortimoCalculoHash.ToString)
                             swInforme.WriteLine(" {0,-18} [{1}]", "Hash Valor......:", ValorHashCalculado)
@@ -210,7 +210,7 @@ Namespace Util.Criptografia
 
             ' The placeholder is written first so that any early exit leaves "0x0000" rather than
             ' the hash of a previous run.
-            Me.ValorHashCalculado = "0x0000"
+            Me.ValorHashCalculado = HashUtil2021.VALOR_HASH_VACIO
             Me.TaskStatus = TaskStatus.WaitingForActivation
             Me.IsBusy = True
 
@@ -228,7 +228,7 @@ Namespace Util.Criptografia
             ' CanExecute may also raise CanExecuteChanged as a side effect.
             If Not CanExecute() Then
                 ' --- Comprobamos que no tengamos ningún campo vacio
-                ValorHashCalculado = "0x0000"
+                ValorHashCalculado = HashUtil2021.VALOR_HASH_VACIO
                 Me.TaskStatus = TaskStatus.Faulted
                 Me.IsBusy = False
                 Exit Sub
@@ -296,7 +296,7 @@ Namespace Util.Criptografia
                                         ProcentajeEvent.Identificador = "Proceso cancelado por el usuario"
                                         Me.Progress.Report(ProcentajeEvent)
                                     End If
-                                    ValorHashCalculado = "0x0000"
+                                    ValorHashCalculado = HashUtil2021.VALOR_HASH_VACIO
                                     Exit Sub
                                 End If
                             End If
@@ -342,7 +342,7 @@ Namespace Util.Criptografia
                 ' Any failure (missing file, access denied, unknown algorithm) ends here with the
                 ' placeholder value. The exception is not rethrown.
                 Me.TaskStatus = TaskStatus.Faulted
-                ValorHashCalculado = "0x0000"
+                ValorHashCalculado = HashUtil2021.VALOR_HASH_VACIO
             Finally
                 Me.IsBusy = False
             End Try

@@ -34,7 +34,7 @@ Namespace Util.Criptografia
         ''' These defaults match the blank case: no text, algorithm None and the "0x0000" sentinel.
         ''' </summary>
         Protected Sub New()
-            Me.ValorHashCalculado = "0x0000"
+            Me.ValorHashCalculado = HashUtil2021.VALOR_HASH_VACIO
             Me.CadenaOriginalDeLaQueCalculaSuValorHash = String.Empty
             Me.AlgortimoCalculoHash = HashUtil2021.HashMetodosE.None
 
@@ -58,11 +58,11 @@ Namespace Util.Criptografia
         ''' </summary>
         Private Sub ExecuteCalculoHash()
             If String.IsNullOrWhiteSpace(Me.CadenaOriginalDeLaQueCalculaSuValorHash) Then
-                _ValorHashCalculado = "0x0000"
+                _ValorHashCalculado = HashUtil2021.VALOR_HASH_VACIO
             Else
                 ' The sentinel is set before hashing, so if the factory or ComputeHash throws, the
                 ' previous result is not left behind.
-                _ValorHashCalculado = "0x0000"
+                _ValorHashCalculado = HashUtil2021.VALOR_HASH_VACIO
                 Using AlgoritmoCripto As System.Security.Cryptography.HashAlgorithm =
                     HashUtil2021.FabricaAlgortimoCriptografico(Me.AlgortimoCalculoHash)
 
@@ -103,7 +103,7 @@ Namespace Util.Criptografia
                         miOutString.WriteLine("El algoritmo criptográfico no esta definido")
                         miOutString.WriteLine("No se puede calcular su valor Hash")
                         miOutString.WriteLine(" {0,-18} [{1}]", "Hash algoritmo..:", Me.AlgortimoCalculoHash.ToString())
-                        miOutString.WriteLine(" {0,-18} [{1}]", "Hash valor......:", "0x0000")
+                        miOutString.WriteLine(" {0,-18} [{1}]", "Hash valor......:", HashUtil2021.VALOR_HASH_VACIO)
                         GoTo fin_de_funcion
                 End Select
 
@@ -111,7 +111,7 @@ Namespace Util.Criptografia
                     miOutString.WriteLine("Cadena con valor NULL, Empty, O WhiteSpace")
                     miOutString.WriteLine("No se puede calcular su valor Hash")
                     miOutString.WriteLine(" {0,-18} [{1}]", "Hash algoritmo..:", Me.AlgortimoCalculoHash.ToString())
-                    miOutString.WriteLine(" {0,-18} [{1}]", "Hash valor......:", "0x0000")
+                    miOutString.WriteLine(" {0,-18} [{1}]", "Hash valor......:", HashUtil2021.VALOR_HASH_VACIO)
                 Else
                     ' The report does not compute anything. It shows the last stored value, which
                     ' is "0x0000" or a stale one until ExecuteTrabajo runs. The length is given in
