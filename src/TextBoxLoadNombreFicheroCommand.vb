@@ -1,7 +1,7 @@
 Imports System.Diagnostics.CodeAnalysis
 Imports System.Windows
 Imports System.Windows.Controls
-Imports Wpf_UC_Libreria_2020
+Imports Dll_Wpf_UC_Libreria_2020
 
 Public NotInheritable Class TextBoxLoadNombreFicheroCommand : Inherits DelegateCommand
 
