@@ -253,12 +253,12 @@ Namespace LayerModelo
                         ' The same progress reporter and token are handed to the hash task.
                         ' Cancellation is checked only after each file has been hashed and added
                         ' to the list.
-                        Using elTest As New HerramientaBuscaRepetidos2021.Util.Criptografia.HashDeUnFicheroCqsTask2021(aFileMasDeUnTamaño.NombreCompletoFichero.NombreFicheroFileInfo,
-                                                                                                                       HerramientaBuscaRepetidos2021.Util.Criptografia.HashUtil2021.HashMetodosE.Md5Hash,
-                                                                                                                       Me.Progress,
-                                                                                                                       Me.TokenCancelacion)
-                            elTest.ExecuteTrabajo()
-                            aFileMasDeUnTamaño.ValorMd5Hash = elTest.ValorHashCalculado
+                        Using hashDelFichero As New HerramientaBuscaRepetidos2021.Util.Criptografia.HashDeUnFicheroCqsTask2021(aFileMasDeUnTamaño.NombreCompletoFichero.NombreFicheroFileInfo,
+                                                                                                                               HerramientaBuscaRepetidos2021.Util.Criptografia.HashUtil2021.HashMetodosE.Md5Hash,
+                                                                                                                               Me.Progress,
+                                                                                                                               Me.TokenCancelacion)
+                            hashDelFichero.ExecuteTrabajo()
+                            aFileMasDeUnTamaño.ValorMd5Hash = hashDelFichero.ValorHashCalculado
                         End Using
 
                         ' From here on the list holds only files that share a size with another
