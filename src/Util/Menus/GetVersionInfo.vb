@@ -48,7 +48,6 @@ Namespace Util.Menus
 
             ' Stays at the current time only when the assembly file is not found.
             Dim dateCompile As DateTime = DateTime.Now
-            ' Modificación Trabajo 2.1
             ' No se devuelve la fecha local, sino la fecha tal y como se guarda en el sistema de ficheros
             ' ha sido modificada por última vez (UTC)
             If File.Exists(fileInfoEnsamblado.FullName) Then dateCompile = File.GetCreationTimeUtc(fileInfoEnsamblado.FullName)
